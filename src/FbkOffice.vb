@@ -249,14 +249,11 @@ Public Class MsOfficeHost
                 ' order.
                 nIndex = Array.IndexOf(exceptSrc, nCode)
                 If nIndex < 0 Then
+                    ' A code not in the table is shifted by 0x350 as in Windows-1251, e.g. 0xC0
+                    ' becomes 0x410 (А) and 0xE0 becomes 0x430 (а); a table target stays as it is.
+                    nCode = nCode + &H350
                 Else
                     nCode = exceptTrg(nIndex)
-                End If
-
-                ' This also applies to a table target that is still in 0x80–0xFF. A code not in
-                ' the table is shifted by 0x340, e.g. 0xC0 becomes 0x400 and 0xE0 becomes 0x420.
-                If &H100 > nCode And nCode > &H7F Then
-                    nCode = nCode + &H340
                 End If
 
                 Select Case nCode
