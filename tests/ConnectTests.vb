@@ -8,7 +8,7 @@ Public Class ConnectTests
         Return addIn
     End Function
 
-    ''' <summary>Presses the Monconv button, answering the dialog and any message box that follows.</summary>
+    ''' <summary>Loads the add-in and presses its button, answering the dialog and any message box after it.</summary>
     Private Shared Sub Press(ByVal app As Object, ByVal answer As DialogResult)
         Load(app)
         Using answerer As New Timer With {.Interval = 100}
