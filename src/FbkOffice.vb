@@ -22,7 +22,7 @@ Imports Access = Microsoft.Office.Interop.Access
     Dim bar As CommandBar
 
     Public Sub OnBeginShutdown(ByRef custom As System.Array) Implements Extensibility.IDTExtensibility2.OnBeginShutdown
-        bar.Delete()
+        stdButton.Delete()
         addInInstance = Nothing
     End Sub
 
@@ -50,7 +50,7 @@ Imports Access = Microsoft.Office.Interop.Access
     ' Extensibility.IDTExtensibility2 Members
     Sub OnDisconnection(ByVal RemoveMode As Extensibility.ext_DisconnectMode, ByRef custom As System.Array) Implements Extensibility.IDTExtensibility2.OnDisconnection
         If RemoveMode <> Extensibility.ext_DisconnectMode.ext_dm_HostShutdown Then
-            Me.OnStartupComplete(custom)
+            stdButton.Delete()
         End If
         officeHost.dispose()
     End Sub
@@ -214,8 +214,10 @@ Public Class MsOfficeHost
 
                 For Each sl In pr.Slides
                     For Each sh In sl.Shapes
-                        fbk = convert2UTF(sh.TextFrame.TextRange.Text)
-                        sh.TextFrame.TextRange.Text = fbk
+                        If sh.HasTextFrame = MsoTriState.msoTrue Then
+                            fbk = convert2UTF(sh.TextFrame.TextRange.Text)
+                            sh.TextFrame.TextRange.Text = fbk
+                        End If
                     Next
                 Next
                 MsgBox("Your PowerPoint document has been converted!" & vbCrLf, MsgBoxStyle.Information, "Monconv 1.1 for MS office!")

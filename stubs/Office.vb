@@ -30,12 +30,17 @@ Namespace Microsoft.Office.Core
         msoButtonCaption = 2
     End Enum
 
+    Public Enum MsoTriState
+        msoTrue = -1
+        msoFalse = 0
+    End Enum
+
     ''' <summary>An application's command bars; each holds its "Standard" bar from the start.</summary>
     Public Class CommandBars
         Inherits List(Of CommandBar)
 
         Public Sub New()
-            Add(New CommandBar("Standard", Me))
+            Add(New CommandBar("Standard"))
         End Sub
 
         Default Public Overloads ReadOnly Property Item(ByVal name As String) As CommandBar
@@ -48,15 +53,9 @@ Namespace Microsoft.Office.Core
     Public Class CommandBar
         Public ReadOnly Name As String
         Public ReadOnly Controls As New CommandBarControls
-        Private ReadOnly owner As CommandBars
 
-        Public Sub New(ByVal name As String, ByVal owner As CommandBars)
+        Public Sub New(ByVal name As String)
             Me.Name = name
-            Me.owner = owner
-        End Sub
-
-        Public Sub Delete()
-            owner.Remove(Me)
         End Sub
     End Class
 
@@ -72,7 +71,7 @@ Namespace Microsoft.Office.Core
         End Property
 
         Public Overloads Function Add(Optional ByVal Type As Object = Nothing, Optional ByVal Id As Object = Nothing, Optional ByVal Parameter As Object = Nothing, Optional ByVal Before As Object = Nothing, Optional ByVal Temporary As Object = Nothing) As CommandBarButton
-            Dim button As New CommandBarButton
+            Dim button As New CommandBarButton With {.owner = Me}
             MyBase.Add(button)
             Return button
         End Function
@@ -82,12 +81,17 @@ Namespace Microsoft.Office.Core
         Public Caption, TooltipText, Tag, OnAction As String
         Public Style As MsoButtonStyle
         Public Visible As Boolean
+        Friend owner As CommandBarControls
 
         Public Event Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean)
 
         ''' <summary>Presses the button, as the user does.</summary>
         Public Sub Execute()
             RaiseEvent Click(Me, False)
+        End Sub
+
+        Public Sub Delete()
+            owner.Remove(Me)
         End Sub
     End Class
 End Namespace
@@ -190,7 +194,14 @@ Namespace Microsoft.Office.Interop.PowerPoint
     End Class
 
     Public Class Shape
-        Public ReadOnly TextFrame As New TextFrame
+        ''' <summary>Nothing for a shape without text, such as a picture.</summary>
+        Public TextFrame As New TextFrame
+
+        Public ReadOnly Property HasTextFrame As Microsoft.Office.Core.MsoTriState
+            Get
+                Return If(TextFrame Is Nothing, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
+            End Get
+        End Property
     End Class
 
     Public Class TextFrame

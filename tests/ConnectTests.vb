@@ -74,24 +74,25 @@ Public Class ConnectTests
     <Fact>
     Public Sub Click_OK_ConvertsEveryPowerPointShape()
         Dim pt As New PowerPoint.Application
-        For Each texts As String() In {({"Ìîíãîë", "«Óëñ»"}), ({"ª¿"})}
+        ' Nothing stands for a picture, which has no text frame.
+        For Each texts As String() In {({Nothing, "Ìîíãîë", "«Óëñ»"}), ({"ª¿"})}
             Dim sl As New PowerPoint.Slide
             For Each text As String In texts
                 Dim sh As New PowerPoint.Shape
-                sh.TextFrame.TextRange.Text = text
+                If text Is Nothing Then sh.TextFrame = Nothing Else sh.TextFrame.TextRange.Text = text
                 sl.Shapes.Add(sh)
             Next
             pt.ActivePresentation.Slides.Add(sl)
         Next
         Press(pt, DialogResult.OK)
-        Assert.Equal({"Монгол", "«Улс»", "Өү"}, pt.ActivePresentation.Slides.SelectMany(Function(s) s.Shapes).Select(Function(sh) sh.TextFrame.TextRange.Text))
+        Assert.Equal({Nothing, "Монгол", "«Улс»", "Өү"}, pt.ActivePresentation.Slides.SelectMany(Function(s) s.Shapes).Select(Function(sh) sh.TextFrame?.TextRange.Text))
     End Sub
 
     <Fact>
-    Public Sub OnBeginShutdown_DeletesTheStandardBar()
+    Public Sub OnBeginShutdown_RemovesOnlyTheMonconvButton()
         Dim wd As New Word.Application
         Load(wd).OnBeginShutdown(Nothing)
-        Assert.Null(wd.CommandBars("Standard"))
+        Assert.Empty(wd.CommandBars("Standard").Controls)
     End Sub
 
 End Class
