@@ -167,7 +167,6 @@ Public Class MsOfficeHost
 
 
     Public Sub convertActiveDoc()
-        Dim fbk As String
 
         Try
             If Not wd Is Nothing Then
@@ -197,8 +196,7 @@ Public Class MsOfficeHost
                         ' Formulas and numeric values are skipped so they are not overwritten with
                         ' converted text.
                         If rn.HasFormula = False And Not IsNumeric(rn.Value2) Then
-                            fbk = convert2UTF(rn.Value2)
-                            rn.Value2 = fbk
+                            rn.Value2 = convert2UTF(rn.Value2)
                         End If
 
                     End If
@@ -215,8 +213,7 @@ Public Class MsOfficeHost
                 For Each sl In pr.Slides
                     For Each sh In sl.Shapes
                         If sh.HasTextFrame = MsoTriState.msoTrue Then
-                            fbk = convert2UTF(sh.TextFrame.TextRange.Text)
-                            sh.TextFrame.TextRange.Text = fbk
+                            sh.TextFrame.TextRange.Text = convert2UTF(sh.TextFrame.TextRange.Text)
                         End If
                     Next
                 Next
