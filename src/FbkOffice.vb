@@ -150,12 +150,10 @@ Public Class MsOfficeHost
     End Property
 
     Public Function addBarButton(ByVal bar As CommandBar, ByVal name As String, ByVal faceId As Integer, ByVal tooltip As String) As CommandBarButton
-        Dim iv As Object = MsoControlType.msoControlButton
-        Dim controlEx As Object = True
         Dim button As CommandBarButton
         ' The fifth argument is Temporary, so the button is not saved into the host's toolbar
         ' settings.
-        button = CType(bar.Controls.Add(iv, , , , controlEx), CommandBarButton)
+        button = CType(bar.Controls.Add(MsoControlType.msoControlButton, , , , True), CommandBarButton)
         With button
             .Caption = name
             .TooltipText = tooltip
