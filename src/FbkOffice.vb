@@ -184,9 +184,6 @@ Public Class MsOfficeHost
 
 
             ElseIf Not xl Is Nothing Then
-                Dim wb As Excel.Workbook = xl.ActiveWorkbook
-                Dim ws As Excel.Worksheet = xl.ActiveSheet
-
                 Dim rn As Excel.Range
                 ' Only the selected cells are converted.
                 For Each rn In xl.Selection

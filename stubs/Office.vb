@@ -144,15 +144,7 @@ Namespace Microsoft.Office.Interop.Excel
     Public Class Application
         Public ReadOnly Property Name As String = "Microsoft Excel"
         Public ReadOnly CommandBars As New Microsoft.Office.Core.CommandBars
-        Public ActiveWorkbook As New Workbook
-        Public ActiveSheet As New Worksheet
         Public Selection As New Range
-    End Class
-
-    Public Class Workbook
-    End Class
-
-    Public Class Worksheet
     End Class
 
     ''' <summary>A cell, or the cells that For Each gives.</summary>
